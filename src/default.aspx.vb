@@ -229,6 +229,19 @@ Partial Class admin_sharedpasswords_default
 
     Protected Sub RadGrid1_ItemDataBound(ByVal sender As Object, ByVal e As Telerik.Web.UI.GridItemEventArgs) Handles RadGrid1.ItemDataBound
 
+        ' Each item under the row's actions menu root carries the row's DataKeyNames values, in
+        ' their order, joined with "¿". The root item keeps its value "RootMenu".
+        If TypeOf e.Item Is GridDataItem Then
+            Dim item As GridDataItem = CType(e.Item, GridDataItem)
+            Dim keyValues As New List(Of String)
+            For Each keyName As String In RadGrid1.MasterTableView.DataKeyNames
+                keyValues.Add(Convert.ToString(item.GetDataKeyValue(keyName)))
+            Next
+            For Each menuItem As RadMenuItem In CType(item.FindControl("RadMenu1"), RadMenu).Items(0).Items
+                menuItem.Value = String.Join("¿", keyValues)
+            Next
+        End If
+
     End Sub
 
 
