@@ -18,7 +18,7 @@ Public Class Browser
     Public Property Page As String
 
     Public Sub New(Optional userID As String = Nothing)
-        client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = False}) With {.BaseAddress = New Uri(Site.Address)}
+        client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = False}) With {.BaseAddress = New Uri(Site.Address), .Timeout = TimeSpan.FromSeconds(10)}
         ' A browser's user agent: ASP.NET writes the focus script only for up-level browsers.
         client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36")
         If userID IsNot Nothing Then

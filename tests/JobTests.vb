@@ -56,6 +56,9 @@ Public Class JobTests
         browser.PostBack(browser.LinkTarget("Password List"))
         browser.PostBack(browser.LinkTarget("Password List"))
         Assert.That(browser.Lists(), [Is].EqualTo(New String() {"\Team\List 12", "\Team\List 11", "\Team\List 10"}))
+
+        browser.PostBack("RadGrid1$f$FilterTextBox_PasswordList", changes:=New Dictionary(Of String, String) From {{"RadGrid1$f$FilterTextBox_PasswordList", ""}})
+        Assert.That(browser.Lists(), Has.Length.EqualTo(10))
     End Sub
 
     <Test>

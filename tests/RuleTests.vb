@@ -37,13 +37,30 @@ Public Class RuleTests
         Dim original As String = File.ReadAllText(config)
         Try
             File.WriteAllText(config, original.Replace("key=""PassiveNode"" value=""False""", "key=""PassiveNode"" value=""True"""))
-            Dim browser As New Browser("admin")
+            Dim browser As Browser = SignInOnceRestarted(passiveNode:=True)
             StringAssert.Contains("<select disabled=""disabled"" id=""BulkActionsCombobox""", browser.Page)
             StringAssert.Contains("<select disabled=""disabled"" id=""GridActionsComboBox""", browser.Page)
         Finally
             File.WriteAllText(config, original)
+            SignInOnceRestarted(passiveNode:=False)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A change to web.config restarts the site a moment later, and a request that meets the old
+    ''' application as it unloads fails: this signs in until the page shows the changed node.
+    ''' </summary>
+    Private Shared Function SignInOnceRestarted(passiveNode As Boolean) As Browser
+        For attempt As Integer = 1 To 30
+            Threading.Thread.Sleep(1000)
+            Try
+                Dim browser As New Browser("admin")
+                If browser.Page IsNot Nothing AndAlso browser.Page.Contains("<select disabled=""disabled"" id=""GridActionsComboBox""") = passiveNode Then Return browser
+            Catch ex As AggregateException
+            End Try
+        Next
+        Throw New TimeoutException("The site did not restart with the changed web.config.")
+    End Function
 
     <Test>
     Public Sub AllRecordsIsSavedAndAppliedOnTheNextVisit()
@@ -65,12 +82,15 @@ Public Class RuleTests
         Assert.That(functions, [Is].EqualTo(New String() {"NoFilter", "Contains", "DoesNotContain", "StartsWith", "EndsWith", "EqualTo", "NotEqualTo", "GreaterThan", "LessThan", "GreaterThanOrEqualTo", "LessThanOrEqualTo"}))
 
         browser.PostBack("RadGrid1$f$FilterFunction_PasswordList", changes:=New Dictionary(Of String, String) From {
-            {"RadGrid1$f$FilterTextBox_PasswordList", "list"}, {"RadGrid1$f$FilterFunction_PasswordList", "DoesNotContain"}})
-        Assert.That(browser.Lists(), [Is].EqualTo(New String() {"\Infrastructure\Web Servers"}))
+            {"RadGrid1$f$FilterTextBox_PasswordList", "web"}, {"RadGrid1$f$FilterFunction_PasswordList", "DoesNotContain"}})
+        Assert.That(browser.Lists(), Has.Length.EqualTo(10).And.No.Member("\Infrastructure\Web Servers"))
+        browser.PostBack(browser.LinkTarget("2"))
+        browser.PostBack("ToggleIDsButton")
+        Assert.That(browser.Lists(), [Is].EqualTo(New String() {"\Team\List 12"}), "the filter and the page keep across postbacks")
 
         browser.PostBack("RadGrid1$f$FilterFunction_TotalPasswords", changes:=New Dictionary(Of String, String) From {
-            {"RadGrid1$f$FilterTextBox_TotalPasswords", "1"}, {"RadGrid1$f$FilterFunction_TotalPasswords", "LessThan"}})
-        Assert.That(browser.Lists(), [Is].Empty)
+            {"RadGrid1$f$FilterTextBox_PasswordList", ""}, {"RadGrid1$f$FilterTextBox_TotalPasswords", "2"}, {"RadGrid1$f$FilterFunction_TotalPasswords", "GreaterThanOrEqualTo"}})
+        Assert.That(browser.Lists(), [Is].EqualTo(New String() {"\Infrastructure\Web Servers"}))
     End Sub
 
 End Class

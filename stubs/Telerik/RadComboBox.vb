@@ -59,11 +59,6 @@ Namespace Telerik.Web.UI
             End Get
         End Property
 
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            RegisterClientFunctions()
-        End Sub
-
         Protected Overrides Sub AddAttributesToRender(writer As HtmlTextWriter)
             MyBase.AddAttributesToRender(writer)
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)

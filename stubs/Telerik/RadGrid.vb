@@ -219,14 +219,19 @@ Namespace Telerik.Web.UI
                     Dim cell As New TableCell()
                     filterItem.Cells.Add(cell)
                     If column.AllowFiltering Then
-                        Dim box As New TextBox() With {.ID = "FilterTextBox_" & column.UniqueName, .Width = column.FilterControlWidth, .AutoPostBack = column.AutoPostBackOnFilter, .Text = column.CurrentFilterValue}
+                        Dim box As New TextBox() With {.ID = "FilterTextBox_" & column.UniqueName, .Width = column.FilterControlWidth, .AutoPostBack = column.AutoPostBackOnFilter}
                         Dim choice As New DropDownList() With {.ID = "FilterFunction_" & column.UniqueName, .AutoPostBack = True}
                         choice.Items.AddRange(FilterMenu.Items.Select(Function(item) New ListItem(item.Text)).ToArray())
-                        choice.SelectedIndex = choice.Items.IndexOf(choice.Items.FindByText(column.CurrentFilterFunction.ToString()))
                         AddHandler box.TextChanged, AddressOf FilterChanged
                         AddHandler choice.SelectedIndexChanged, AddressOf FilterChanged
                         cell.Controls.Add(box)
                         cell.Controls.Add(choice)
+                        ' Set once the controls keep view state, so that a later postback compares
+                        ' the posted filter with the one that the rows were bound with.
+                        If view IsNot Nothing Then
+                            box.Text = column.CurrentFilterValue
+                            choice.SelectedIndex = choice.Items.IndexOf(choice.Items.FindByText(column.CurrentFilterFunction.ToString()))
+                        End If
                     End If
                 Next
             End If

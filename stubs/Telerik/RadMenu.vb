@@ -82,11 +82,6 @@ Namespace Telerik.Web.UI
             Next
         End Sub
 
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            RegisterClientFunctions()
-        End Sub
-
         Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
             Dim all As List(Of RadMenuItem) = AllItems()
             For Each item As RadMenuItem In Items

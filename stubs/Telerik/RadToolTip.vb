@@ -29,11 +29,6 @@ Namespace Telerik.Web.UI
             End Get
         End Property
 
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            RegisterClientFunctions()
-        End Sub
-
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             Dim target As Control = NamingContainer.FindControl(TargetControlID)
             If target Is Nothing OrElse Not target.Visible Then Return

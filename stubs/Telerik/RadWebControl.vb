@@ -24,7 +24,8 @@ Namespace Telerik.Web.UI
         ''' <summary>
         ''' Registers the client functions and the page's __doPostBack before the form renders.
         ''' </summary>
-        Protected Sub RegisterClientFunctions()
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
             Page.ClientScript.GetPostBackEventReference(Me, "")
             Page.ClientScript.RegisterClientScriptBlock(GetType(RadWebControl), "RadClientFunctions",
                 "function radMenuItemClicking(link, handler, target, argument) {" & vbCrLf &
