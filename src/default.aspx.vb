@@ -233,12 +233,9 @@ Partial Class admin_sharedpasswords_default
         ' their order, joined with "¿". The root item keeps its value "RootMenu".
         If TypeOf e.Item Is GridDataItem Then
             Dim item As GridDataItem = CType(e.Item, GridDataItem)
-            Dim keyValues As New List(Of String)
-            For Each keyName As String In RadGrid1.MasterTableView.DataKeyNames
-                keyValues.Add(Convert.ToString(item.GetDataKeyValue(keyName)))
-            Next
+            Dim keyValues As String = String.Join("¿", RadGrid1.MasterTableView.DataKeyNames.Select(Function(keyName) Convert.ToString(item.GetDataKeyValue(keyName))))
             For Each menuItem As RadMenuItem In CType(item.FindControl("RadMenu1"), RadMenu).Items(0).Items
-                menuItem.Value = String.Join("¿", keyValues)
+                menuItem.Value = keyValues
             Next
         End If
 

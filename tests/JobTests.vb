@@ -32,7 +32,7 @@ Public Class JobTests
         StringAssert.Contains("<td align=""center"">2</td>", page)
         StringAssert.IsMatch("i0_NotesImage"" src=""[./]*/images/black-alert-16.png""", page)
         StringAssert.IsMatch("i0_RadToolTip1""[^>]*>\s*Rotate after each release\s*</div><script", page)
-        Assert.That(Regex.Matches(page, "i0_\w+Image"" src=""/images/yes.png""").Count + Regex.Matches(page, "i0_ProvideAccessReason"" src=""/images/yes.png""").Count, [Is].EqualTo(3), "the three ticks")
+        Assert.That(Regex.Matches(page, "id=""RadGrid1_i0_\w+"" src=""/images/yes.png""").Count, [Is].EqualTo(3), "the three ticks")
         StringAssert.DoesNotContain("i1_NotesImage", page)
         StringAssert.Contains("WebForm_AutoFocus('RadGrid1_f_FilterTextBox_PasswordList')", page)
     End Sub

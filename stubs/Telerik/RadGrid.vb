@@ -176,8 +176,9 @@ Namespace Telerik.Web.UI
             Dim first As Integer = 0
             Dim count As Integer = view.Count
             If AllowPaging Then
-                ViewState("PageCount") = Math.Max(1, CInt(Math.Ceiling(view.Count / PageSize)))
-                CurrentPageIndex = Math.Max(0, Math.Min(CurrentPageIndex, GetState("PageCount", 1) - 1))
+                Dim pageCount As Integer = Math.Max(1, CInt(Math.Ceiling(view.Count / PageSize)))
+                ViewState("PageCount") = pageCount
+                CurrentPageIndex = Math.Min(CurrentPageIndex, pageCount - 1)
                 first = CurrentPageIndex * PageSize
                 count = Math.Min(PageSize, view.Count - first)
             End If
