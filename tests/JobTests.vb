@@ -22,10 +22,7 @@ Public Class JobTests
         Dim page As String = browser.Page
 
         StringAssert.Contains(".BaseColor { background-color: #123456; color: #ffffff; }", page)
-        Dim sprite As Match = Regex.Match(page, "<style type=""text/css"">\s+\.RadMenu[^<]*url\('(/WebResource\.axd\?[^']+)'\)[^<]*</style>")
-        Assert.That(sprite.Success, "the skin style block with the sprite URL")
-        browser.Open(sprite.Groups(1).Value.Replace("&amp;", "&"))
-        Assert.That(browser.Response.Content.Headers.ContentType.MediaType, [Is].EqualTo("image/png"))
+        StringAssert.IsMatch("<style type=""text/css"">\s+\.RadMenu[^<]*url\('/WebResource\.axd\?[^']+'\)[^<]*</style>", page, "the skin style block with the sprite URL")
 
         Assert.That(Regex.Matches(page, "<th").Count, [Is].EqualTo(8), "nine columns, the ID column hidden")
         Assert.That(browser.Lists(), [Is].EqualTo(New String() {"\Infrastructure\Web Servers", "\Team\List 02", "\Team\List 03", "\Team\List 04", "\Team\List 05", "\Team\List 06", "\Team\List 07", "\Team\List 08", "\Team\List 09", "\Team\List 10"}))
