@@ -76,9 +76,11 @@ Namespace Telerik.Web.UI
             Dim state As Triplet = CType(savedState, Triplet)
             MyBase.LoadViewState(state.First)
             Dim all As List(Of RadMenuItem) = AllItems()
+            Dim texts As String() = CType(state.Second, String())
+            Dim values As String() = CType(state.Third, String())
             For i As Integer = 0 To all.Count - 1
-                all(i).Text = CType(state.Second, String())(i)
-                all(i).Value = CType(state.Third, String())(i)
+                all(i).Text = texts(i)
+                all(i).Value = values(i)
             Next
         End Sub
 
