@@ -41,7 +41,7 @@ Partial Class admin_sharedpasswords_default
 
         ' The value is split on "¿": element 0 is the password list ID, 4 the site ID and 5 the
         ' password strength policy ID.
-        Dim valueArray() As String = e.Item.Value.ToString().Split("¿"c)
+        Dim valueArray() As String = e.Item.Value.Split("¿"c)
 
         Session.Remove("PasswordID")
 
@@ -181,7 +181,7 @@ Partial Class admin_sharedpasswords_default
 
         Dim script As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
 
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", script.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", script, True)
 
     End Sub
 

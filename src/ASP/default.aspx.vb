@@ -421,14 +421,14 @@ Partial Public Class admin_passwords_default_aspx
     Public Sub BindTreePathLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
         ' The link text is the HTML-encoded tree path, not just the list name.
-        lit.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Eval("CombinedTreePath").ToString()), CultureInfo.CurrentCulture))
+        lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("CombinedTreePath").ToString()))
     End Sub
 
     Public Sub BindPasswordListLink(sender As Object, e As EventArgs)
         Dim button As LinkButton = CType(sender, LinkButton)
         ' The argument has the form "ID¿encoded name", so the command handler can split it on ¿.
         ' For example, ID 42 with name "A&B" gives "42¿A&amp;B".
-        button.CommandArgument = Convert.ToString(String.Format("{0}¿{1}", Eval("PasswordListID"), HttpUtility.HtmlEncode(Eval("PasswordList").ToString())), CultureInfo.CurrentCulture)
+        button.CommandArgument = String.Format("{0}¿{1}", Eval("PasswordListID"), HttpUtility.HtmlEncode(Eval("PasswordList").ToString()))
     End Sub
 
     Private Function BuildNotesImage() As WebControls.Image
@@ -447,8 +447,8 @@ Partial Public Class admin_passwords_default_aspx
         Dim container As GridItem = CType(img.BindingContainer, GridItem)
         ' An empty or NULL Guide gives a hidden spacer image. Any text shows the alert icon, whose
         ' tooltip displays the Guide.
-        img.ImageUrl = Convert.ToString(IIf(CObj(HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString())) Is DBNull.Value Or HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) = "", "~/images/spacer.gif", "~/images/black-alert-16.png"), CultureInfo.CurrentCulture)
-        img.Visible = CBool(IIf(CObj(HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString())) Is DBNull.Value Or HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) = "", "false", "true"))
+        img.ImageUrl = Convert.ToString(IIf(HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) Is DBNull.Value Or HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) = "", "~/images/spacer.gif", "~/images/black-alert-16.png"), CultureInfo.CurrentCulture)
+        img.Visible = CBool(IIf(HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) Is DBNull.Value Or HttpUtility.HtmlEncode(DataBinder.Eval(container.DataItem, "Guide").ToString()) = "", "false", "true"))
     End Sub
 
     Private Function BuildNotesToolTip() As RadToolTip
@@ -476,7 +476,7 @@ Partial Public Class admin_passwords_default_aspx
 
     Public Sub BindGuideLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-        lit.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Eval("Guide")), CultureInfo.CurrentCulture))
+        lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("Guide")))
     End Sub
 
     Private Sub BuildPasswordListTemplate(container As Control)
@@ -519,7 +519,7 @@ Partial Public Class admin_passwords_default_aspx
 
     Public Sub BindDescriptionLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-        lit.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Eval("Description")), CultureInfo.CurrentCulture))
+        lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("Description")))
     End Sub
 
     Private Function BuildDescriptionColumn() As GridTemplateColumn
@@ -546,7 +546,7 @@ Partial Public Class admin_passwords_default_aspx
 
     Public Sub BindSiteLocationLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-        lit.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Eval("SiteLocation")), CultureInfo.CurrentCulture))
+        lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("SiteLocation")))
     End Sub
 
     Private Function BuildSiteLocationColumn() As GridTemplateColumn
@@ -572,7 +572,7 @@ Partial Public Class admin_passwords_default_aspx
 
     Public Sub BindTotalPasswordsLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
-        lit.SetDataBoundString(0, Convert.ToString(HttpUtility.HtmlEncode(Eval("TotalPasswords")), CultureInfo.CurrentCulture))
+        lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("TotalPasswords")))
     End Sub
 
     Private Function BuildTotalPasswordsColumn() As GridTemplateColumn
