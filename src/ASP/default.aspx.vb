@@ -411,14 +411,14 @@ Partial Public Class admin_passwords_default_aspx
         button.OnClientClick = "NavFromAdminWarning();"
         button.CommandName = "ViewPasswords"
         Dim lit As New DataBoundLiteralControl(1, 1)
-        AddHandler lit.DataBinding, AddressOf BindTreePathLiteral
+        AddHandler lit.DataBinding, AddressOf BindCombinedTreePathLiteral
         Dim parser As IParserAccessor = button
         parser.AddParsedSubObject(lit)
         AddHandler button.DataBinding, AddressOf BindPasswordListLink
         Return button
     End Function
 
-    Public Sub BindTreePathLiteral(sender As Object, e As EventArgs)
+    Public Sub BindCombinedTreePathLiteral(sender As Object, e As EventArgs)
         Dim lit As DataBoundLiteralControl = CType(sender, DataBoundLiteralControl)
         ' The link text is the HTML-encoded tree path, not just the list name.
         lit.SetDataBoundString(0, HttpUtility.HtmlEncode(Eval("CombinedTreePath").ToString()))
